@@ -14,7 +14,6 @@ if [ ${#need[@]} -gt 0 ]; then
 fi
 
 service postgresql start
-until su postgres -c "psql -qAtc 'SELECT 1'" >/dev/null 2>&1; do sleep 1; done
 if [ -z "$(su postgres -c "psql -qAtc \"SELECT 1 FROM pg_roles WHERE rolname = 'mt0601b'\"")" ]; then
     su postgres -c "psql -qc \"CREATE ROLE mt0601b LOGIN PASSWORD 'mt0601b'\""
     su postgres -c "createdb -O mt0601b mt0601b"
