@@ -741,9 +741,9 @@ Module modMT0601
                             Next
                             str1Line &= strRowData(strRowData.Length - 1)
                     End Select
-                    ' The age check always reads field index 9, whatever the row layout. Rows it
-                    ' rejects are dropped from the rewritten file.
-                    If fncCheckOldData(strRowData(9)) = True Then
+                    ' The age check reads the row's date: field 9, or field 8 of a ten-field row, which
+                    ' the inserted blank moves to 9. Rows it rejects are dropped from the rewritten file.
+                    If fncCheckOldData(strRowData(If(strRowData.Length = 10, 8, 9))) = True Then
                         My.Computer.FileSystem.WriteAllText(fileTemp, str1Line & vbNewLine, True, System.Text.Encoding.Default)
                     End If
 
@@ -896,7 +896,7 @@ Module modMT0601
 
     ''' <summary>
     ''' Splits one fixed-width terminal record into strRowData(0) to (13), in the same order as
-    ''' HtFldNum. Reading starts at index 1, so the first character of the line is skipped. Widths
+    ''' HtFldNum, starting at the first character of the line. Widths
     ''' come from frmMT0601.gudtMyIni. The caller must pass an array of at least 14 elements. A line
     ''' shorter than the sum of the widths makes Substring throw, and the exception is not caught
     ''' here.
@@ -905,7 +905,7 @@ Module modMT0601
 
         Dim intPosi As Integer = 1
         With frmMT0601
-            intPosi = 1           '区分
+            intPosi = 0           '区分
             strRowData(0) = str1Line.Substring(intPosi, .gudtMyIni.Xml桁数_区分)         '区分
             intPosi += CInt(.gudtMyIni.Xml桁数_区分)
             strRowData(1) = str1Line.Substring(intPosi, .gudtMyIni.Xml桁数_店番)         '店番
