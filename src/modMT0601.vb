@@ -671,6 +671,7 @@ Module modMT0601
         If My.Computer.FileSystem.FileExists(fileTemp) Then
             My.Computer.FileSystem.DeleteFile(fileTemp)
         End If
+        My.Computer.FileSystem.WriteAllText(fileTemp, "", False, System.Text.Encoding.Default)
 
         Try
             '   文字コードを指定して開く()
@@ -720,7 +721,7 @@ Module modMT0601
                                 str1Line &= "," & str処理日 & "," & str処理結果
                             End If
                         ' Rows with fewer than 10 fields throw on strRowData(9). That goes to the
-                        ' Catch below, which deletes the history file.
+                        ' Catch below, which leaves the history file as it was.
                         Case Else
                             ' Short values in field 9 get a "07/" or "08/" prefix, chosen by Val
                             ' of their leading number. "12/01 10:00" gives 12, which is above 8,
@@ -753,15 +754,13 @@ Module modMT0601
             Dim strMsg As String
             strMsg = "受信履歴の表示処理失敗 ： " & ex.Message
             MessageBox.Show(strMsg, "確認", MessageBoxButtons.OK, MessageBoxIcon.Error)
-            ' On any error the history file is deleted. The copy below then makes the temp lines
-            ' written so far the whole new history. If none were written, no history file is left
-            ' at all.
-            If My.Computer.FileSystem.FileExists(fileRecv) Then
-                My.Computer.FileSystem.DeleteFile(fileRecv)
+            ' On any error the temp file is deleted, so the copy below is skipped and the history
+            ' file is left as it was.
+            If My.Computer.FileSystem.FileExists(fileTemp) Then
+                My.Computer.FileSystem.DeleteFile(fileTemp)
             End If
         End Try
-        ' If every row was dropped, or the file was empty, no temp file exists, so the history
-        ' file is left as it was.
+        ' If every row was dropped, the empty temp file empties the history file.
         If My.Computer.FileSystem.FileExists(fileTemp) Then
             ' This runs after the Using block has closed the parser, so the history file is no
             ' longer held open when it is overwritten.

@@ -35,11 +35,10 @@ Public Class HandyTests
     End Sub
 
     <Fact>
-    Public Sub ReMakeHistoryLeavesAnEmptyOrAllOldHistoryAsItWas()
-        Dim strOld As String = "C.dat,1,2,3,4,5,6,7,8,20/01/01 10:00:00,10,---,---"
-        Dim strFile As String = fncWriteHistory(strOld)
+    Public Sub ReMakeHistoryEmptiesAnAllOldHistory()
+        Dim strFile As String = fncWriteHistory("C.dat,1,2,3,4,5,6,7,8,20/01/01 10:00:00,10,---,---")
         subReMake履歴("", "")
-        Assert.Equal({strOld}, IO.File.ReadAllLines(strFile))
+        Assert.Empty(IO.File.ReadAllLines(strFile))
         fncWriteHistory()
         subReMake履歴("", "")
         Assert.Empty(IO.File.ReadAllLines(strFile))
