@@ -262,7 +262,7 @@ Module modMT0601
         gstrUserDir = ""
         Dim info As FileVersionInfo = _
         FileVersionInfo.GetVersionInfo(gstrAPL_PATH & "\clsCommDB.dll")
-        If CDbl(Val(info.ProductVersion.Replace(".", ""))) >= 2050 Then
+        If Val(info.ProductVersion.Replace(".", "")) >= 2050 Then
             If gobjCommDB.gintSYS_TYPE = 1 Then
                 C_DIR_HANDY = "\" & gobjCommDB.mstrUSER_DIR & "\" & gobjCommDB.gstrUSER_ID & "\Handy"
                 gstrUserDir = "\" & gobjCommDB.mstrUSER_DIR & "\" & gobjCommDB.gstrUSER_ID
@@ -880,7 +880,7 @@ Module modMT0601
             If intPosi = 8 Then
                 ' For example, "24/05/10 09:15" becomes "2024/05/10" before CDate parses it, so
                 ' the first 8 characters must be a two-digit-year date.
-                strWk2Mnth = "20" & (strRecvDate.Substring(0, 8))
+                strWk2Mnth = "20" & strRecvDate.Substring(0, 8)
                 If CDate(strWk2Mnth) < Today.AddMonths(-2) Then
                     Return False
                 End If
@@ -906,31 +906,31 @@ Module modMT0601
         With frmMT0601
             intPosi = 0           '区分
             strRowData(0) = str1Line.Substring(intPosi, .gudtMyIni.Xml桁数_区分)         '区分
-            intPosi += CInt(.gudtMyIni.Xml桁数_区分)
+            intPosi += .gudtMyIni.Xml桁数_区分
             strRowData(1) = str1Line.Substring(intPosi, .gudtMyIni.Xml桁数_店番)         '店番
-            intPosi += CInt(.gudtMyIni.Xml桁数_店番)
+            intPosi += .gudtMyIni.Xml桁数_店番
             strRowData(2) = str1Line.Substring(intPosi, .gudtMyIni.Xml桁数_号機)         '号機
-            intPosi += CInt(.gudtMyIni.Xml桁数_号機)
+            intPosi += .gudtMyIni.Xml桁数_号機
             strRowData(3) = str1Line.Substring(intPosi, .gudtMyIni.Xml桁数_汎用)         '汎用
-            intPosi += CInt(.gudtMyIni.Xml桁数_汎用)
+            intPosi += .gudtMyIni.Xml桁数_汎用
             strRowData(4) = str1Line.Substring(intPosi, .gudtMyIni.Xml桁数_JAN)          'JAN
-            intPosi += CInt(.gudtMyIni.Xml桁数_JAN)
+            intPosi += .gudtMyIni.Xml桁数_JAN
             strRowData(5) = str1Line.Substring(intPosi, .gudtMyIni.Xml桁数_数量)         '数量
-            intPosi += CInt(.gudtMyIni.Xml桁数_数量)
+            intPosi += .gudtMyIni.Xml桁数_数量
             strRowData(6) = str1Line.Substring(intPosi, .gudtMyIni.Xml桁数_日付)         '日付
-            intPosi += CInt(.gudtMyIni.Xml桁数_日付)
+            intPosi += .gudtMyIni.Xml桁数_日付
             strRowData(7) = str1Line.Substring(intPosi, .gudtMyIni.Xml桁数_時刻)         '時刻
-            intPosi += CInt(.gudtMyIni.Xml桁数_時刻)
+            intPosi += .gudtMyIni.Xml桁数_時刻
             strRowData(8) = str1Line.Substring(intPosi, .gudtMyIni.Xml桁数_担当)         '担当
-            intPosi += CInt(.gudtMyIni.Xml桁数_担当)
+            intPosi += .gudtMyIni.Xml桁数_担当
             strRowData(9) = str1Line.Substring(intPosi, .gudtMyIni.Xml桁数_仕入先)       '仕入
-            intPosi += CInt(.gudtMyIni.Xml桁数_仕入先)
+            intPosi += .gudtMyIni.Xml桁数_仕入先
             strRowData(10) = str1Line.Substring(intPosi, .gudtMyIni.Xml桁数_帳合先)       '帳合
-            intPosi += CInt(.gudtMyIni.Xml桁数_帳合先)
+            intPosi += .gudtMyIni.Xml桁数_帳合先
             strRowData(11) = str1Line.Substring(intPosi, .gudtMyIni.Xml桁数_原価)         '原価
-            intPosi += CInt(.gudtMyIni.Xml桁数_原価)
+            intPosi += .gudtMyIni.Xml桁数_原価
             strRowData(12) = str1Line.Substring(intPosi, .gudtMyIni.Xml桁数_売価)         '売価
-            intPosi += CInt(.gudtMyIni.Xml桁数_売価)
+            intPosi += .gudtMyIni.Xml桁数_売価
             ' The last field's width is not added to intPosi, so any characters after 部門FLG are
             ' ignored.
             strRowData(13) = str1Line.Substring(intPosi, .gudtMyIni.Xml桁数_部門FLG)     '部門FLG
