@@ -902,7 +902,7 @@ Module modMT0601
     ''' </summary>
     Public Sub subToArrayHtFormat(ByVal str1Line As String, ByRef strRowData() As String)
 
-        Dim intPosi As Integer = 1
+        Dim intPosi As Integer
         With frmMT0601
             intPosi = 0           '区分
             strRowData(0) = str1Line.Substring(intPosi, .gudtMyIni.Xml桁数_区分)         '区分
