@@ -905,35 +905,35 @@ Module modMT0601
         Dim intPosi As Integer
         With frmMT0601
             intPosi = 0           '区分
-            strRowData(0) = str1Line.Substring(intPosi, .gudtMyIni.Xml桁数_区分)         '区分
+            strRowData(HtFldNum.区分) = str1Line.Substring(intPosi, .gudtMyIni.Xml桁数_区分)         '区分
             intPosi += .gudtMyIni.Xml桁数_区分
-            strRowData(1) = str1Line.Substring(intPosi, .gudtMyIni.Xml桁数_店番)         '店番
+            strRowData(HtFldNum.店番) = str1Line.Substring(intPosi, .gudtMyIni.Xml桁数_店番)         '店番
             intPosi += .gudtMyIni.Xml桁数_店番
-            strRowData(2) = str1Line.Substring(intPosi, .gudtMyIni.Xml桁数_号機)         '号機
+            strRowData(HtFldNum.号機) = str1Line.Substring(intPosi, .gudtMyIni.Xml桁数_号機)         '号機
             intPosi += .gudtMyIni.Xml桁数_号機
-            strRowData(3) = str1Line.Substring(intPosi, .gudtMyIni.Xml桁数_汎用)         '汎用
+            strRowData(HtFldNum.汎用) = str1Line.Substring(intPosi, .gudtMyIni.Xml桁数_汎用)         '汎用
             intPosi += .gudtMyIni.Xml桁数_汎用
-            strRowData(4) = str1Line.Substring(intPosi, .gudtMyIni.Xml桁数_JAN)          'JAN
+            strRowData(HtFldNum.商品) = str1Line.Substring(intPosi, .gudtMyIni.Xml桁数_JAN)          'JAN
             intPosi += .gudtMyIni.Xml桁数_JAN
-            strRowData(5) = str1Line.Substring(intPosi, .gudtMyIni.Xml桁数_数量)         '数量
+            strRowData(HtFldNum.数量) = str1Line.Substring(intPosi, .gudtMyIni.Xml桁数_数量)         '数量
             intPosi += .gudtMyIni.Xml桁数_数量
-            strRowData(6) = str1Line.Substring(intPosi, .gudtMyIni.Xml桁数_日付)         '日付
+            strRowData(HtFldNum.日付) = str1Line.Substring(intPosi, .gudtMyIni.Xml桁数_日付)         '日付
             intPosi += .gudtMyIni.Xml桁数_日付
-            strRowData(7) = str1Line.Substring(intPosi, .gudtMyIni.Xml桁数_時刻)         '時刻
+            strRowData(HtFldNum.時刻) = str1Line.Substring(intPosi, .gudtMyIni.Xml桁数_時刻)         '時刻
             intPosi += .gudtMyIni.Xml桁数_時刻
-            strRowData(8) = str1Line.Substring(intPosi, .gudtMyIni.Xml桁数_担当)         '担当
+            strRowData(HtFldNum.担当) = str1Line.Substring(intPosi, .gudtMyIni.Xml桁数_担当)         '担当
             intPosi += .gudtMyIni.Xml桁数_担当
-            strRowData(9) = str1Line.Substring(intPosi, .gudtMyIni.Xml桁数_仕入先)       '仕入
+            strRowData(HtFldNum.仕入) = str1Line.Substring(intPosi, .gudtMyIni.Xml桁数_仕入先)       '仕入
             intPosi += .gudtMyIni.Xml桁数_仕入先
-            strRowData(10) = str1Line.Substring(intPosi, .gudtMyIni.Xml桁数_帳合先)       '帳合
+            strRowData(HtFldNum.帳合) = str1Line.Substring(intPosi, .gudtMyIni.Xml桁数_帳合先)       '帳合
             intPosi += .gudtMyIni.Xml桁数_帳合先
-            strRowData(11) = str1Line.Substring(intPosi, .gudtMyIni.Xml桁数_原価)         '原価
+            strRowData(HtFldNum.原価) = str1Line.Substring(intPosi, .gudtMyIni.Xml桁数_原価)         '原価
             intPosi += .gudtMyIni.Xml桁数_原価
-            strRowData(12) = str1Line.Substring(intPosi, .gudtMyIni.Xml桁数_売価)         '売価
+            strRowData(HtFldNum.売価) = str1Line.Substring(intPosi, .gudtMyIni.Xml桁数_売価)         '売価
             intPosi += .gudtMyIni.Xml桁数_売価
             ' The last field's width is not added to intPosi, so any characters after 部門FLG are
             ' ignored.
-            strRowData(13) = str1Line.Substring(intPosi, .gudtMyIni.Xml桁数_部門FLG)     '部門FLG
+            strRowData(HtFldNum.部門FLG) = str1Line.Substring(intPosi, .gudtMyIni.Xml桁数_部門FLG)     '部門FLG
         End With
 
     End Sub
